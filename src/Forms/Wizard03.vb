@@ -98,7 +98,7 @@ Public Class Wizard03
         }) = False Then
             Threading.Thread.Sleep(1000)
             Cursor.Current = Cursors.Default
-            MessageBox.Show("デフォルトアカウントを初期化できませんでした。(0)", "デフォルトアカウントのリセット", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("デフォルトアカウントを初期化できませんでした。(999)", "デフォルトアカウントのリセット", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End If
         Return True
