@@ -60,8 +60,8 @@ Module Program
                     End Select
                     SendMessage(stream, CType(reply.BaseStream, MemoryStream).ToArray())
                 Loop
-            Catch ex As IOException
-                ' The client disconnected.
+            Catch ex As Exception
+                ' The client disconnected, or sent what this stand-in does not speak.
             End Try
         End Using
     End Sub
