@@ -5,13 +5,12 @@ Imports System.Text
 
 Namespace MedicalSupport.Common.Base
     Public Class LegacyDecrypter
+        Private Shared ReadOnly Key As Byte() = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes("ResetDefaultAccount"))
+
         Private Shared Function CreateAes() As Aes
             Dim aes As Aes = Aes.Create()
-            Using sha As SHA256 = SHA256.Create()
-                Dim hash As Byte() = sha.ComputeHash(Encoding.UTF8.GetBytes("ResetDefaultAccount"))
-                aes.Key = hash
-                aes.IV = hash.Take(16).ToArray()
-            End Using
+            aes.Key = Key
+            aes.IV = Key.Take(16).ToArray()
             Return aes
         End Function
 

@@ -13,6 +13,7 @@ Imports Microsoft.Data.Sqlite
 
 Module Program
     Private ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}
+    Private Const ServerName As String = "SqlServerStandIn"
     Private ConnectionString As String
 
     Sub Main(args As String())
@@ -97,7 +98,6 @@ Module Program
 
     Private Sub WriteLoginAck(reply As BinaryWriter, login As Byte())
         Dim database As String = Encoding.Unicode.GetString(login, BitConverter.ToUInt16(login, 68), BitConverter.ToUInt16(login, 70) * 2)
-        Dim name As String = "SqlServerStandIn"
 
         ' ENVCHANGE: database (1), then the SQL collation (7) that SqlClient needs for string parameters.
         reply.Write(CByte(&HE3))
@@ -113,9 +113,9 @@ Module Program
 
         ' LOGINACK: SQL interface, TDS 7.4, program name and version.
         reply.Write(CByte(&HAD))
-        reply.Write(CUShort(10 + name.Length * 2))
+        reply.Write(CUShort(10 + ServerName.Length * 2))
         reply.Write(New Byte() {1, &H74, 0, 0, 4})
-        WriteBVarchar(reply, name)
+        WriteBVarchar(reply, ServerName)
         reply.Write(New Byte() {11, 0, 0, 0})
         WriteDone(reply, &HFD, 0, 0, 0)
     End Sub
@@ -224,14 +224,13 @@ Module Program
                 End Using
             End Using
         Catch ex As SqliteException
-            Dim server As String = "SqlServerStandIn"
             reply.Write(CByte(&HAA))
-            reply.Write(CUShort(14 + ex.Message.Length * 2 + server.Length * 2))
+            reply.Write(CUShort(14 + ex.Message.Length * 2 + ServerName.Length * 2))
             reply.Write(50000)
             reply.Write(New Byte() {1, 16})
             reply.Write(CUShort(ex.Message.Length))
             reply.Write(Encoding.Unicode.GetBytes(ex.Message))
-            WriteBVarchar(reply, server)
+            WriteBVarchar(reply, ServerName)
             reply.Write(CByte(0))
             reply.Write(1)
             WriteDone(reply, doneToken, &H2, 0, 0)
