@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Reflection
+Imports System.Windows.Forms
 Imports GlobalDefinitions.Definitions
 Imports MedicalSupport.Common.Base
 Imports ResetDefaultAccount.Classes
@@ -37,6 +38,22 @@ Public Class WizardTests
     Private Shared Sub StoreSetting(name As String, value As String)
         Query("UPDATE MM_GlobalSettings SET FieldValue = @p1 WHERE FieldName = @p0", name, value)
     End Sub
+
+    ''' <summary>Runs the action, closing each message box that it shows, and returns their captions.</summary>
+    Private Shared Function CloseMessageBoxes(action As Action) As List(Of String)
+        Dim captions As New List(Of String)
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                           captions.Add(box.Text)
+                                           box.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+        Return captions
+    End Function
 
     <Fact>
     Public Sub StartupInsertsDefaultSettingsThenReadsStoredOnes()
@@ -93,6 +110,35 @@ Public Class WizardTests
             Assert.True(IsDBNull(row("Memo")))
             Assert.False(CBool(row("Disabled")))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ResetReportsFailureWhenTheDatabaseDropsAnInsert()
+        Query("DELETE FROM M_User")
+        Assert.True(DbUtil.Insert_MUser(New UserCard With {.UserCode = 0, .UserName = "Changed", .LoginID = "changed",
+            .DecodedPassword = "changed", .AuthorityCode = 5, .PostCode = 5}))
+        ' A trigger that drops each insert, written for SQLite, on which the stand-in runs the SQL.
+        Query("CREATE TRIGGER DropInsert BEFORE INSERT ON M_User BEGIN SELECT RAISE(IGNORE); END")
+        Try
+            ' On a thread of its own, so that an insert that repeats itself fails the wait instead of hanging.
+            Dim insert As Task(Of Boolean) = Task.Run(Function() DbUtil.Insert_MUser(New UserCard With {.UserCode = 1,
+                .UserName = "ME", .LoginID = "ME", .DecodedPassword = "me", .AuthorityCode = 0, .PostCode = 1}))
+            Assert.True(insert.Wait(10000))
+            Assert.False(insert.Result)
+
+            Dim reset As Boolean = True
+            Using wizard As New Wizard03
+                Dim captions As List(Of String) = CloseMessageBoxes(
+                    Sub() reset = CBool(GetType(Wizard03).GetMethod("ResetAccount", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing)))
+                Assert.Equal({"デフォルトアカウントのリセット", "デフォルトアカウントのリセット"}, captions)
+            End Using
+            Assert.False(reset)
+        Finally
+            Query("DROP TRIGGER DropInsert")
+        End Try
+        Dim rows As DataRowCollection = Query("SELECT UserName FROM M_User").Rows
+        Assert.Equal(1, rows.Count)
+        Assert.Equal("管理者", CStr(rows(0)(0)))
     End Sub
 
     <Fact>

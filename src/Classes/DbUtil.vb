@@ -231,7 +231,7 @@ Public Class DbUtil
                     Return True
                 End If
 
-                Return Insert_MUser(mu)
+                Return False
             Catch ex As Exception
                 MessageBox.Show(ex.Message, Definitions.Constants.SUBSYSTEM_NAME,
                     MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -197,6 +197,7 @@ Public Class UserCard
         Me._UserName = ""
         Me._LoginID = ""
         Me._EncodedPassword = ""
+        Me._DecodedPassword = ""
 
         Me._PostCode = -99
         Me._PostName = ""

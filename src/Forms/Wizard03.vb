@@ -116,13 +116,11 @@ Public Class Wizard03
 
         ' Runs system (999), administrator (0), then equipment manager (1); each call shows its
         ' own error on failure, and later accounts are still attempted.
-        RestoreAccount_999()
-        RestoreAccount_0()
-        RestoreAccount_1()
+        Dim result As Boolean = RestoreAccount_999() And RestoreAccount_0() And RestoreAccount_1()
 
         Threading.Thread.Sleep(1000)
         Cursor.Current = Cursors.Default
-        Return True
+        Return result
 
     End Function
 #End Region
