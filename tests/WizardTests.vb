@@ -142,13 +142,14 @@ Public Class WizardTests
     End Sub
 
     <Fact>
-    Public Sub SettingThatIsNotBooleanIsLoggedAndLeavesEquipNoAuto()
+    Public Sub SettingThatIsNotBooleanIsLoggedReportedAndLeavesEquipNoAuto()
         Dim log As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Error.log")
         File.Delete(log)
         StoreSetting("EquipNo_Auto", "Maybe")
         GLOBALSETTINGSInfo.EquipNo_Auto = True
         Try
             Assert.Equal(-1, DbUtil.GetGlobalSettings_Get())
+            Assert.Equal({"デフォルトアカウントのリセット"}, CloseMessageBoxes(AddressOf CommonUtil.InitializeSystem))
         Finally
             StoreSetting("EquipNo_Auto", "True")
         End Try

@@ -32,8 +32,10 @@ Public Class CommonUtil
             Return False
         End If
 
-        ' The return code is ignored, so a failed settings read still lets this return True.
-        DbUtil.GetGlobalSettings_Get()
+        ' A failed settings read returns False too, so InitializeSystem reports it.
+        If (DbUtil.GetGlobalSettings_Get() <> 0) Then
+            Return False
+        End If
 
         Return True
     End Function
