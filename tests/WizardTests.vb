@@ -55,6 +55,13 @@ Public Class WizardTests
         Return captions
     End Function
 
+    ''' <summary>Runs Wizard03's own reset of the default accounts.</summary>
+    Private Shared Function ResetAccount() As Boolean
+        Using wizard As New Wizard03
+            Return CBool(GetType(Wizard03).GetMethod("ResetAccount", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing))
+        End Using
+    End Function
+
     <Fact>
     Public Sub StartupInsertsDefaultSettingsThenReadsStoredOnes()
         Query("DELETE FROM MM_GlobalSettings")
@@ -91,9 +98,7 @@ Public Class WizardTests
         Assert.True(DbUtil.Insert_MUser(New UserCard With {.UserCode = 0, .UserName = "Changed", .LoginID = "changed",
             .DecodedPassword = "changed", .AuthorityCode = 5, .PostCode = 5, .Memo = "note", .Disabled = True}))
 
-        Using wizard As New Wizard03
-            Assert.True(CBool(GetType(Wizard03).GetMethod("ResetAccount", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing)))
-        End Using
+        Assert.True(ResetAccount())
 
         Dim expected As Object()() = {
             New Object() {0, "管理者", "Administrator", "admin", 0, 1},
@@ -127,11 +132,7 @@ Public Class WizardTests
             Assert.False(insert.Result)
 
             Dim reset As Boolean = True
-            Using wizard As New Wizard03
-                Dim captions As List(Of String) = CloseMessageBoxes(
-                    Sub() reset = CBool(GetType(Wizard03).GetMethod("ResetAccount", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(wizard, Nothing)))
-                Assert.Equal({"デフォルトアカウントのリセット", "デフォルトアカウントのリセット"}, captions)
-            End Using
+            Assert.Equal({"デフォルトアカウントのリセット", "デフォルトアカウントのリセット"}, CloseMessageBoxes(Sub() reset = ResetAccount()))
             Assert.False(reset)
         Finally
             Query("DROP TRIGGER DropInsert")
