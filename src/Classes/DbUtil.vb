@@ -12,25 +12,25 @@ Public Class DbUtil
     'DB間のコネクションを開く
     Public Shared Function DB_Connect() As Integer
 
-        Dim strSQL As String
+        Dim strConnectionString As String
 
         ' SQL authentication uses the stored user and password. Any other mode uses integrated
         ' security with the current Windows user name.
         If (DBInfo.AuthorizationMode = AuthoMode.SQlAuthorMode) Then
             'SQlモードの設定
-            strSQL = "Data Source=" & DBInfo.Server &
+            strConnectionString = "Data Source=" & DBInfo.Server &
                     ";Initial Catalog=" & DBInfo.DataBase &
                     ";Persist Security Info=True;User ID=" & DBInfo.UID &
                     ";Password=" & DBInfo.PWD
         Else
             'WindowsNTモードの設定
-            strSQL = "SERVER=" & DBInfo.Server &
+            strConnectionString = "SERVER=" & DBInfo.Server &
                     ";DATABASE=" & DBInfo.DataBase &
                     ";UID=" & Environment.UserName &
                     ";APP=MicrosoftR WindowsR Operating System;Trusted_Connection=Yes;"
         End If
 
-        GdbCONN = New SqlConnection(strSQL)
+        GdbCONN = New SqlConnection(strConnectionString)
 
         Try
             GdbCONN.Open()
