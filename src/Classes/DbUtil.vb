@@ -94,8 +94,7 @@ Public Class DbUtil
             If DT.Rows.Count > 0 Then
                 ' The stored value is encrypted and only the first matching row is read. The plain
                 ' result is cached for CheckSystemPassword.
-                Dim strPassword As String = MedicalSupport.Common.Base.LegacyDecrypter.Decrypt(CStr(DT.Rows.Item(0)("FieldValue")))
-                GLOBALSETTINGSInfo.DeletePassword = strPassword
+                GLOBALSETTINGSInfo.DeletePassword = MedicalSupport.Common.Base.LegacyDecrypter.Decrypt(CStr(DT.Rows.Item(0)("FieldValue")))
             Else
                 '該当項目がない場合は、初期値で登録する
                 sql = "INSERT INTO MM_GlobalSettings (FieldName, FieldValue) VALUES (" &

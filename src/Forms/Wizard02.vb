@@ -62,8 +62,7 @@ Public Class Wizard02
         Using dlg As New Wizard03()
             ' Hidden rather than closed while Wizard03 is shown modally.
             Me.Hide()
-            Dim dlgRet As DialogResult = dlg.ShowDialog()
-            If dlgRet <> DialogResult.OK Then
+            If dlg.ShowDialog() <> DialogResult.OK Then
                 Return
             End If
 
